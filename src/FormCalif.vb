@@ -49,6 +49,28 @@ Public Class FormCalif
     End Sub
 
     ''' <summary>
+    ''' Gives the form the group, exam and student data that the loads read.
+    ''' </summary>
+    Public Sub New(ByVal clave_ciclo_escolar As String, ByVal periodo As String, ByVal clave_grupo As String, ByVal clave_materia As String, _
+                   ByVal rpe_profesor As String, ByVal obj_tipo_examen As Short, ByVal ordinario As Boolean, ByVal facultad As String, _
+                   ByVal clave_plan As String, ByVal clave_carrera As String, ByVal generacion As Short, ByVal claveGrado As String, ByVal impresion As Boolean)
+        Me.New()
+        Me.clave_ciclo_escolar = clave_ciclo_escolar
+        Me.periodo = periodo
+        Me.clave_grupo = clave_grupo
+        Me.clave_materia = clave_materia
+        Me.rpe_profesor = rpe_profesor
+        Me.obj_tipo_examen = obj_tipo_examen
+        Me.ordinario = ordinario
+        Me.facultad = facultad
+        Me.clave_plan = clave_plan
+        Me.clave_carrera = clave_carrera
+        Me.generacion = generacion
+        Me.claveGrado = claveGrado
+        Me.impresion = impresion
+    End Sub
+
+    ''' <summary>
     ''' Uses the claveUnica field, which is 0 by default; 0 loads the whole group.
     ''' </summary>
     Public Function Cargar_dll() As DataTable
@@ -130,6 +152,7 @@ Public Class FormCalif
         If Regresa_Num_Examenes(DS_Datos.Tables(10), clave_materia, num_examenes) = False Then
             Return False
         End If
+        Regresa_NumeroExamenesxParcial(DS_Datos.Tables(TABLAS.NUM_EXAMENES), parcialesxmateria)
 
         If DS_Datos.Tables(TABLAS.INSCRIP) IsNot Nothing AndAlso DS_Datos.Tables(TABLAS.INSCRIP).Rows.Count > 0 Then
             Dim dt_filtrado As DataTable = Nothing
@@ -184,6 +207,32 @@ Public Class FormCalif
     End Function
 
 #Region "Para datatable"
+
+    ''' <summary>
+    ''' Binds a new grade table to the grid and adds a row for each enrolled student. No enrolments
+    ''' leave the table empty.
+    ''' </summary>
+    Private Function Preparar_Datos(ByRef datagridview_datos As DataGridView, ByVal clave_ciclo_escolar As String, ByVal periodo As String, ByVal clave_grupo As String, _
+                                    ByVal clave_materia As String, ByRef area_materia As Integer, ByVal DS_Datos As DataSet, _
+                                    ByVal obj_tipo_examen As ComunesCalif.Comunes.TIPOSEXAMEN_MEDICINA, ByVal ordinario As Boolean, ByVal facultad As String, _
+                                    ByVal DT_Inscripcioness As DataTable, ByVal clavePlanEstudios As Short, ByVal claveCarrera As String) As Boolean
+        Dim dt_datagrid As DataTable = Crea_Columnas_DataTablexCodigo2(obj_tipo_examen, ordinario, clavePlanEstudios, claveCarrera)
+        Dim existen_calificaciones As Boolean = False
+        Dim cambio_sinodal As Boolean = False
+        Dim contador_extras As Short = 0
+        Dim lclave_materia_kardex As New ArrayList
+        lclave_materia_kardex.Add(clave_materia)
+
+        datagridview_datos.DataSource = Nothing
+        datagridview_datos.DataSource = dt_datagrid
+        datagridview_datos = Prepara_Columnas_DataGridView2(datagridview_datos, obj_tipo_examen, ordinario, clavePlanEstudios, claveCarrera)
+        If DT_Inscripcioness IsNot Nothing Then
+            For i As Short = 0 To DT_Inscripcioness.Rows.Count - 1
+                dt_datagrid = Inserta_Renglones_DataTablexCodigo2(DT_Inscripcioness.Rows(i), dt_datagrid, i, DS_Datos, obj_tipo_examen, existen_calificaciones, facultad, cambio_sinodal, contador_extras, lclave_materia_kardex, clavePlanEstudios, claveCarrera)
+            Next
+        End If
+        Return True
+    End Function
 
     ''' <summary>
     ''' The column set depends on faculty and exam type. Every column written later must exist here,
@@ -304,7 +353,7 @@ Public Class FormCalif
     ''' headers apply to 009, 092, 010 and 824, and other faculties get "Parcial".
     ''' </summary>
     Private Function Prepara_Columnas_DataGridView2(ByVal dgv_datos As DataGridView, ByVal obj_tipo_examen As ComunesCalif.Comunes.TIPOSEXAMEN_MEDICINA, ByVal ordinario As Boolean, ByVal clavePlanEstudios As Short, ByVal claveCarrera As String) As DataGridView
-        dgv_datos = Configura_Columna(dgv_datos, "Numero", "Num.", True, True, True, DataGridViewContentAlignment.NotSet, DataGridViewContentAlignment.MiddleCenter, Color.White)
+        dgv_datos = Configura_Columna(dgv_datos, "numero", "Num.", True, True, True, DataGridViewContentAlignment.NotSet, DataGridViewContentAlignment.MiddleCenter, Color.White)
         dgv_datos = Configura_Columna(dgv_datos, "clave_unica", "Clave Única", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.LightGray, 1)
         dgv_datos = Configura_Columna(dgv_datos, "nombre_alumno", "Nombre de Alumno", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleLeft, Color.White)
         'Calificaciones
@@ -1442,7 +1491,7 @@ Public Class FormCalif
     ''' Inserta_Renglones_DataTablexCodigo, so its fixed-width cells stay empty.
     ''' </summary>
     Private Function Prepara_Columnas_DataGridView(ByVal dgv_datos As DataGridView) As DataGridView
-        dgv_datos = Configura_Columna(dgv_datos, "Numero", "Num.", True, True, True, DataGridViewContentAlignment.NotSet, DataGridViewContentAlignment.MiddleCenter, Color.White)
+        dgv_datos = Configura_Columna(dgv_datos, "numero", "Num.", True, True, True, DataGridViewContentAlignment.NotSet, DataGridViewContentAlignment.MiddleCenter, Color.White)
         dgv_datos = Configura_Columna(dgv_datos, "clave_materia", "Clave Materia", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.LightGray, 1)
         dgv_datos = Configura_Columna(dgv_datos, "materia", "Materia", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleLeft, Color.White)
         dgv_datos = Configura_Columna(dgv_datos, "descripcion", "Descripcion", True, True, False, DataGridViewContentAlignment.MiddleCenter, DataGridViewContentAlignment.MiddleCenter, Color.LightGray, 3)
