@@ -271,7 +271,7 @@ Public Class FormCalif
         column.ReadOnly = False
         dt.Columns.Add(column)
 
-        If facultad = "020" OrElse facultad = "009" OrElse facultad = "092" OrElse facultad = "010" OrElse "824" Then
+        If facultad = "020" OrElse facultad = "009" OrElse facultad = "092" OrElse facultad = "010" OrElse facultad = "824" Then
             column = New DataColumn("nombre_corto")
             column.DataType = Type.GetType("System.String")
             column.AllowDBNull = True
@@ -496,7 +496,7 @@ Public Class FormCalif
         Else 'Para los grupos de Regularización
 
             'En la FMVZ no hay ordinario
-            If facultad = "009" OrElse Me.facultad = "092" OrElse Me.facultad = "824" OrElse "010" Then
+            If facultad = "009" OrElse Me.facultad = "092" OrElse Me.facultad = "824" OrElse Me.facultad = "010" Then
                 If obj_tipo_examen = ComunesCalif.Comunes.TIPOSEXAMEN_MEDICINA.PARCIAL_EXTRAORDINARIO OrElse obj_tipo_examen = ComunesCalif.Comunes.TIPOSEXAMEN_MEDICINA.PARCIAL_ORDINARIO OrElse obj_tipo_examen = ComunesCalif.Comunes.TIPOSEXAMEN_MEDICINA.PARCIAL_PROMEDIO Then
                     renglon = Busca_Calificaciones_ParcialesxClaveUnica2(DS_Datos.Tables(TABLAS.PARCIAL_PUB), obj_participantes("clave_unica"), renglon, obj_tipo_examen, existen_calificaciones, mostrar_alumno, calificaciones, contador_calif, contador_lit, clavePlanEstudios, claveCarrera)
 
@@ -696,7 +696,7 @@ Public Class FormCalif
                         If obj_participantes("clave_unica") = DT_Kardex.Rows(i)("clave_unica") AndAlso obj_participantes("cve_plan_estudios") = DT_Kardex.Rows(i)("cve_plan_estudios") AndAlso obj_participantes("cve_carrera") = DT_Kardex.Rows(i)("cve_carrera") AndAlso obj_participantes("generacion") = DT_Kardex.Rows(i)("generacion") AndAlso lclave_materia_kardex(i_2) = DT_Kardex.Rows(i)("clave_materia") Then
                             Select Case DT_Kardex.Rows(i)("clave_tipo_examen") 'Para el kardex, solo se verifica si cuenta con calificacion
                                 Case ComunesCalif.Comunes.TIPOSEXAMEN_MEDICINA.ORDINARIO
-                                    If OBJ_COMUNES_CALIF.Valida_Calificacion_ExtraOrdinario2(DT_Kardex.Rows(i)("calificacion"), contador_calif, num_examenes, contador_lit, calificaciones, Me.facultad, clavePlanEstudios, claveCarrera) Then
+                                    If OBJ_COMUNES_CALIF.Valida_Calificacion_ExtraOrdinario2(DT_Kardex.Rows(i)("calificacion").ToString, contador_calif, num_examenes, contador_lit, calificaciones, Me.facultad, clavePlanEstudios, claveCarrera) Then
                                         mostrar_extraordinario_aprobado = True
                                         mostrar_alumno = True
                                     End If
@@ -763,7 +763,7 @@ Public Class FormCalif
                         If obj_participantes("clave_unica") = DT_Kardex.Rows(i)("clave_unica") AndAlso obj_participantes("cve_plan_estudios") = DT_Kardex.Rows(i)("cve_plan_estudios") AndAlso obj_participantes("cve_carrera") = DT_Kardex.Rows(i)("cve_carrera") AndAlso obj_participantes("generacion") = DT_Kardex.Rows(i)("generacion") AndAlso lclave_materia_kardex(i_2) = DT_Kardex.Rows(i)("clave_materia") Then
                             Select Case DT_Kardex.Rows(i)("clave_tipo_examen") 'Para el kardex, solo se verifica si cuenta con calificacion
                                 Case ComunesCalif.Comunes.TIPOSEXAMEN_MEDICINA.ORDINARIO
-                                    If Valida_Calificacion_Ordinario_Tit2(DT_Kardex.Rows(i)("calificacion"), contador_calif, num_examenes, contador_lit, calificaciones, DT_Kardex.Rows(i)("id_modalidad_sd"), clavePlanEstudios, claveCarrera) Then
+                                    If Valida_Calificacion_Ordinario_Tit2(DT_Kardex.Rows(i)("calificacion").ToString, contador_calif, num_examenes, contador_lit, calificaciones, DT_Kardex.Rows(i)("id_modalidad_sd"), clavePlanEstudios, claveCarrera) Then
                                         mostrar_titulo_reprobado = True
                                         mostrar_alumno = True
                                     End If
@@ -772,7 +772,7 @@ Public Class FormCalif
                                         renglon = Regresa_Numero_Fecha_Acta(renglon, DT_Kardex.Rows(i))
                                     End If
                                 Case ComunesCalif.Comunes.TIPOSEXAMEN_MEDICINA.EXTRAORDINARIO
-                                    If Valida_Calificacion_ExtraOrdinario_Tit2(DT_Kardex.Rows(i)("calificacion"), contador_calif, num_examenes, contador_lit, calificaciones, clavePlanEstudios, claveCarrera) Then
+                                    If Valida_Calificacion_ExtraOrdinario_Tit2(DT_Kardex.Rows(i)("calificacion").ToString, contador_calif, num_examenes, contador_lit, calificaciones, clavePlanEstudios, claveCarrera) Then
                                         mostrar_titulo_aprobado = True
                                         mostrar_alumno = True
                                     Else
@@ -1011,10 +1011,8 @@ Public Class FormCalif
                                                     OBJ_COMUNES_CALIF = New ComunesCalif.Comunes()
                                                     OBJ_COMUNES_CALIF.setCiclo(clave_ciclo_escolar)
                                                 End If
-                                                ' CStr on a null grade throws. The empty handler
-                                                ' swallows it, so the student stays hidden unless an
-                                                ' earlier row showed them.
-                                                If (OBJ_COMUNES_CALIF.Valida_Tipo_Examen_Derecho2(contador_lit, calificaciones, clavePlanEstudios) = ComunesCalif.Comunes.TIPO_EXAM.ORD OrElse OBJ_COMUNES_CALIF.Es_Parcial(ordinario)) AndAlso CStr(DT_Kardex.Rows(i)("calificacion")).Trim <> "SD" Then
+                                                ' A null grade reads as "", so it is not SD.
+                                                If (OBJ_COMUNES_CALIF.Valida_Tipo_Examen_Derecho2(contador_lit, calificaciones, clavePlanEstudios) = ComunesCalif.Comunes.TIPO_EXAM.ORD OrElse OBJ_COMUNES_CALIF.Es_Parcial(ordinario)) AndAlso DT_Kardex.Rows(i)("calificacion").ToString.Trim <> "SD" Then
                                                     renglon("calificacion") = DT_Kardex.Rows(i)("calificacion")
                                                     renglon("nombre_corto") = DT_Kardex.Rows(i)("nombre_corto")
                                                     existen_calificaciones = True
@@ -1345,17 +1343,16 @@ Public Class FormCalif
             For j As Short = 0 To lmaterias_pasantia.Count - 1
                 If CType(lmaterias_pasantia(j), MATPASANTIA).tiene_revalidacion = 0 Then 'No tiene revalidaciones
                     num_requisitos_materia = BuscaNumMateriasRequisito(CType(lmaterias_pasantia(j), MATPASANTIA).clave_materia, dt_requisitos)
+                    num_requisitos_pasado = 0
                     For k As Short = 0 To dt_requisitos.Rows.Count - 1
                         If CType(lmaterias_pasantia(j), MATPASANTIA).clave_materia = dt_requisitos.Rows(k)("clave_materia") Then 'Encontró esa materia en la consulta
-                            num_requisitos_pasado = 0
                             For l As Short = 0 To dt_materias.Rows.Count - 1
                                 If dt_requisitos.Rows(k)("clave_materia_requisito") = dt_materias.Rows(l)("clave_materia") Then 'Encontro esa materia requisito dentro de las materias pasadas por el alumno
                                     num_requisitos_pasado = num_requisitos_pasado + 1
                                 End If
                             Next
-                            ' The count of matching passed subjects is reset for each requisite
-                            ' row and compared with the total requisite rows of the subject. With
-                            ' one requisite passed once, 1 equals 1 and the subject is marked.
+                            ' The passed requisites of the subject are counted across its
+                            ' requisite rows. Once all of them are passed, the subject is marked.
                             If num_requisitos_pasado = num_requisitos_materia Then
                                 ModificarLista(lmaterias_pasantia, CType(lmaterias_pasantia(j), MATPASANTIA).clave_materia, 1, False)
                             End If
@@ -1388,15 +1385,14 @@ Public Class FormCalif
 
     ''' <summary>
     ''' Returns True when there are no revalidation rows, or when at least one listed subject got a
-    ''' revalidation. tiene_revalidacion receives the revalidation row's clave_materia, so a key
-    ''' above 32767 overflows the Short parameter of ModificarLista.
+    ''' revalidation, marked by tiene_revalidacion = 1.
     ''' </summary>
     Private Function ValidaRevalidaciones(ByRef lmaterias_pasantia As ArrayList, ByVal dt_revalidaciones As DataTable) As Boolean 'valida que no haya hecho revalidaciones por materia
         If dt_revalidaciones IsNot Nothing AndAlso dt_revalidaciones.Rows.Count > 0 Then 'Primero busca en revalidaciones del alumno si tiene materias pasadas
             For i As Short = 0 To lmaterias_pasantia.Count - 1
                 For j As Short = 0 To dt_revalidaciones.Rows.Count - 1
                     If CType(lmaterias_pasantia(i), MATPASANTIA).clave_materia = dt_revalidaciones.Rows(j)("clave_materia_revalidada") Then 'Encontró la materia revalidada junto con su materia requisito
-                        ModificarLista(lmaterias_pasantia, CType(lmaterias_pasantia(i), MATPASANTIA).clave_materia, dt_revalidaciones.Rows(j)("clave_materia"), True)
+                        ModificarLista(lmaterias_pasantia, CType(lmaterias_pasantia(i), MATPASANTIA).clave_materia, 1, True)
                     End If
                 Next
             Next
@@ -1581,7 +1577,7 @@ Public Class FormCalif
                 Return conj_datos
             End If
         Catch ex As Exception
-
+            MessageBox.Show("Error al consultar datos de pasantía", "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
         If sqlconexion.State = ConnectionState.Open Then
             sqlconexion.Close()
@@ -1804,7 +1800,7 @@ Public Class FormCalif
                         If obj_participantes("clave_unica") = DT_Kardex.Rows(i)("clave_unica") AndAlso obj_participantes("cve_plan_estudios") = DT_Kardex.Rows(i)("cve_plan_estudios") AndAlso obj_participantes("cve_carrera") = DT_Kardex.Rows(i)("cve_carrera") AndAlso obj_participantes("generacion") = DT_Kardex.Rows(i)("generacion") AndAlso lclave_materia_kardex(i_2) = DT_Kardex.Rows(i)("clave_materia") Then
                             Select Case DT_Kardex.Rows(i)("clave_tipo_examen") 'Para el kardex, solo se verifica si cuenta con calificacion
                                 Case ComunesCalif.Comunes.TIPOSEXAMEN_MEDICINA.ORDINARIO
-                                    If Valida_Calificacion_ExtraOrdinario(DT_Kardex.Rows(i)("calificacion"), contador_calif, num_examenes, contador_lit, calificaciones, DT_Kardex.Rows(i)("id_modalidad_sd"), clavePlanEstudios, claveCarrera) Then
+                                    If Valida_Calificacion_ExtraOrdinario(DT_Kardex.Rows(i)("calificacion").ToString, contador_calif, num_examenes, contador_lit, calificaciones, DT_Kardex.Rows(i)("id_modalidad_sd"), clavePlanEstudios, claveCarrera) Then
                                         mostrar_extraordinario_aprobado = True
                                         mostrar_alumno = True
                                     End If
@@ -1912,8 +1908,8 @@ Public Class FormCalif
         adaptador.SelectCommand.Parameters.Item("@periodo").Value = periodo
         adaptador.SelectCommand.Parameters.Add("@clave_grupo", SqlDbType.Char, 3)
         adaptador.SelectCommand.Parameters.Item("@clave_grupo").Value = grupo
-        ' @clave_materia is Int, so the string key must be numeric. Otherwise execution fails and
-        ' Nothing is returned.
+        ' @clave_materia is Int, so the string key must be numeric. Otherwise execution fails, an
+        ' error message is shown and Nothing is returned.
         adaptador.SelectCommand.Parameters.Add("@clave_materia", SqlDbType.Int, 5)
         adaptador.SelectCommand.Parameters.Item("@clave_materia").Value = clave_materia
         adaptador.SelectCommand.Parameters.Add("@examen_regu", SqlDbType.Int, 1)
@@ -1934,7 +1930,7 @@ Public Class FormCalif
                 Return conj_datos
             End If
         Catch ex As Exception
-
+            MessageBox.Show("Error al consultar calificaciones", "ERROR", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
         If sqlconexion.State = ConnectionState.Open Then
             sqlconexion.Close()
@@ -1965,8 +1961,7 @@ Public Class FormCalif
     ''' <summary>
     ''' Value type, so entries read from an ArrayList are copies; see ModificarLista.
     ''' requisito_pasado = 1 means the requisites are met and the subject is listed.
-    ''' tiene_revalidacion = 0 means no revalidation; otherwise it holds the revalidation row's
-    ''' clave_materia.
+    ''' tiene_revalidacion = 1 means the subject has a revalidation, and 0 that it has none.
     ''' </summary>
     Public Structure MATPASANTIA
         Public clave_materia As String

@@ -35,6 +35,11 @@ Public Class GruposTests
         Dim mostrado As DataTable = Forma("A01", "101", Comunes.TIPOSEXAMEN_MEDICINA.ORDINARIO, True, "020", "L", False).Cargar_dll()
         Assert.Equal({"8", "5.5", "SD", "4", "NP"}, Columna(mostrado, "calificacion"))
         Assert.Equal(5, Forma("A01", "101", Comunes.TIPOSEXAMEN_MEDICINA.ORDINARIO, True, "020", "M", True).Cargar_dll().Rows.Count)
+
+        ' An ordinary grade not captured yet (NULL) still shows the student, with no grade.
+        Dim sinCalificacion As DataTable = Forma("A04", "101", Comunes.TIPOSEXAMEN_MEDICINA.ORDINARIO, True, "020").Cargar_dll()
+        Assert.Equal({"1008"}, Columna(sinCalificacion, "clave_unica"))
+        Assert.True(sinCalificacion.Rows(0).IsNull("calificacion"))
     End Sub
 
     <Fact>
@@ -72,6 +77,9 @@ Public Class GruposTests
         Dim dt As DataTable = Forma("R01", "101", 2, False, "011").Cargar_dll()
         Assert.Equal({"6", "NP"}, Columna(dt, "calificacion"))
         Assert.False(dt.Columns.Contains("fecha_acta"))
+
+        ' Other faculties have only numbered partials: the partial ordinary rows show nobody.
+        Assert.Equal(0, Forma("R01", "101", Comunes.TIPOSEXAMEN_MEDICINA.PARCIAL_ORDINARIO, False, "011").Cargar_dll().Rows.Count)
     End Sub
 
     <Fact>

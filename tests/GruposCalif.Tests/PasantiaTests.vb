@@ -30,8 +30,10 @@ Public Class PasantiaTests
     End Sub
 
     <Fact>
-    Public Sub RequisitoNoAprobado_DejaFueraLaMateriaYLasOtrasConservanSuNumero()
+    Public Sub Requisitos_UnoNoAprobadoDejaFueraLaMateriaYLasOtrasConservanSuNumero()
         Assert.Equal({"1 204 Practica I", "3 206 Seminario"}, Materias("2020", "ABC", "2002"))
+        ' 303 of plan 2023 has two requisites, both passed.
+        Assert.Equal({"1 303 Clinica II"}, Materias("2023", "XYZ", "2010"))
     End Sub
 
     <Fact>
@@ -39,6 +41,8 @@ Public Class PasantiaTests
         Assert.Null(Materias("2021", "ABC", "2007"))
         Assert.Equal({"1 302 Clinica I", "2 303 Clinica II"}, Materias("2021", "ABC", "2008"))
         Assert.Null(Materias("2021", "ABC", "2009"))
+        ' The revalidation's subject key, 40000, is above the range of a Short.
+        Assert.Null(Materias("2021", "ABC", "2011"))
     End Sub
 
     <Fact>
