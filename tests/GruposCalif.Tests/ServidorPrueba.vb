@@ -1,3 +1,7 @@
+' The tests run one at a time: under Mono, two threads that create FormCalif's Windows Forms
+' controls at once can crash the test host.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Starts the SQL Server stand-in once, on the port where the conexion setting points, with db/ and
 ''' the test data.
