@@ -25,7 +25,7 @@ Public Class FormCalif
     Private impresion As Boolean
 
     Private sqlconexion As SqlClient.SqlConnection 'Variable global de la conexion
-    Private DT_Inscripcioness As DataTable
+    Private DT_Inscripciones As DataTable
     Private OBJ_COMUNES_CALIF As ComunesCalif.Comunes
     ''' <summary>
     ''' 0 means the whole group; any other value limits loading to that student.
@@ -80,11 +80,11 @@ Public Class FormCalif
         OBJ_COMUNES_CALIF = New ComunesCalif.Comunes()
         OBJ_COMUNES_CALIF.setCiclo(clave_ciclo_escolar)
 
-        ' The steps run in this order because Cargar_Datos fills area_materia, DT_Inscripcioness
+        ' The steps run in this order because Cargar_Datos fills area_materia, DT_Inscripciones
         ' and num_examenes by reference for the two checks that follow. Any False gives Nothing.
-        If Cargar_Datos(ds_datos, clave_ciclo_escolar, periodo, clave_grupo, clave_materia, area_materia, DT_Inscripcioness, num_examenes, claveUnica) Then
+        If Cargar_Datos(ds_datos, clave_ciclo_escolar, periodo, clave_grupo, clave_materia, area_materia, DT_Inscripciones, num_examenes, claveUnica) Then
             If TipoExamen_vs_NumExamenes(obj_tipo_examen, num_examenes) Then
-                If Cargar_DatagridView(dgv_datos, area_materia, ds_datos, ordinario, facultad, DT_Inscripcioness, clave_plan, clave_carrera) Then
+                If Cargar_DatagridView(dgv_datos, area_materia, ds_datos, ordinario, facultad, DT_Inscripciones, clave_plan, clave_carrera) Then
                     Return dgv_datos.DataSource
                 End If
             End If
@@ -94,7 +94,7 @@ Public Class FormCalif
 
     ''' <summary>
     ''' Loads only the student with this clave_unica, and 0 loads the whole group. A key with no
-    ''' enrolment leaves DT_Inscripcioness as Nothing while loading still reports success.
+    ''' enrolment leaves DT_Inscripciones as Nothing while loading still reports success.
     ''' </summary>
     Public Function Cargar_dll(ByVal claveUnica As Integer) As DataTable
 
@@ -103,9 +103,9 @@ Public Class FormCalif
         OBJ_COMUNES_CALIF = New ComunesCalif.Comunes()
         OBJ_COMUNES_CALIF.setCiclo(clave_ciclo_escolar)
 
-        If Cargar_Datos(ds_datos, clave_ciclo_escolar, periodo, clave_grupo, clave_materia, area_materia, DT_Inscripcioness, num_examenes, claveUnica) Then
+        If Cargar_Datos(ds_datos, clave_ciclo_escolar, periodo, clave_grupo, clave_materia, area_materia, DT_Inscripciones, num_examenes, claveUnica) Then
             If TipoExamen_vs_NumExamenes(obj_tipo_examen, num_examenes) Then
-                If Cargar_DatagridView(dgv_datos, area_materia, ds_datos, ordinario, facultad, DT_Inscripcioness, clave_plan, clave_carrera) Then
+                If Cargar_DatagridView(dgv_datos, area_materia, ds_datos, ordinario, facultad, DT_Inscripciones, clave_plan, clave_carrera) Then
                     Return dgv_datos.DataSource
                 End If
             End If
@@ -131,7 +131,7 @@ Public Class FormCalif
     ''' Returns False when the query fails, has no enrolments, or lacks the area or exam count.
     ''' </summary>
     Private Function Cargar_Datos(ByRef DS_Datos As DataSet, ByVal clave_ciclo_escolar As String, _
-                                  ByVal perido As String, ByVal clave_grupo As String, _
+                                  ByVal periodo As String, ByVal clave_grupo As String, _
                                   ByVal clave_materia As String, ByRef area_materia As Integer, _
                                   ByRef DT_Inscripciones As DataTable, _
                                   ByRef num_examenes As Short, ByVal claveUnica As Integer) As Boolean
@@ -194,9 +194,9 @@ Public Class FormCalif
     ''' </summary>
     Private Function Cargar_DatagridView(ByRef datagridview_datos As DataGridView, ByRef area_materia As Integer, _
                                          ByVal DS_Datos As DataSet, ByVal ordinario As Boolean, _
-                                         ByVal facultad As String, ByVal DT_Inscripcioness As DataTable, ByVal clavePlanEstudios As Short, ByVal claveCarrera As String) As Boolean
+                                         ByVal facultad As String, ByVal DT_Inscripciones As DataTable, ByVal clavePlanEstudios As Short, ByVal claveCarrera As String) As Boolean
         dgv_datos = datagridview_datos
-        If Preparar_Datos(datagridview_datos, clave_ciclo_escolar, periodo, clave_grupo, clave_materia, area_materia, DS_Datos, obj_tipo_examen, ordinario, facultad, DT_Inscripcioness, clavePlanEstudios, claveCarrera) Then
+        If Preparar_Datos(datagridview_datos, clave_ciclo_escolar, periodo, clave_grupo, clave_materia, area_materia, DS_Datos, obj_tipo_examen, ordinario, facultad, DT_Inscripciones, clavePlanEstudios, claveCarrera) Then
             datagridview_datos = dgv_datos
         Else
             Return False
@@ -215,7 +215,7 @@ Public Class FormCalif
     Private Function Preparar_Datos(ByRef datagridview_datos As DataGridView, ByVal clave_ciclo_escolar As String, ByVal periodo As String, ByVal clave_grupo As String, _
                                     ByVal clave_materia As String, ByRef area_materia As Integer, ByVal DS_Datos As DataSet, _
                                     ByVal obj_tipo_examen As ComunesCalif.Comunes.TIPOSEXAMEN_MEDICINA, ByVal ordinario As Boolean, ByVal facultad As String, _
-                                    ByVal DT_Inscripcioness As DataTable, ByVal clavePlanEstudios As Short, ByVal claveCarrera As String) As Boolean
+                                    ByVal DT_Inscripciones As DataTable, ByVal clavePlanEstudios As Short, ByVal claveCarrera As String) As Boolean
         Dim dt_datagrid As DataTable = Crea_Columnas_DataTablexCodigo2(obj_tipo_examen, ordinario, clavePlanEstudios, claveCarrera)
         Dim existen_calificaciones As Boolean = False
         Dim cambio_sinodal As Boolean = False
@@ -226,9 +226,9 @@ Public Class FormCalif
         datagridview_datos.DataSource = Nothing
         datagridview_datos.DataSource = dt_datagrid
         datagridview_datos = Prepara_Columnas_DataGridView2(datagridview_datos, obj_tipo_examen, ordinario, clavePlanEstudios, claveCarrera)
-        If DT_Inscripcioness IsNot Nothing Then
-            For i As Short = 0 To DT_Inscripcioness.Rows.Count - 1
-                dt_datagrid = Inserta_Renglones_DataTablexCodigo2(DT_Inscripcioness.Rows(i), dt_datagrid, i, DS_Datos, obj_tipo_examen, existen_calificaciones, facultad, cambio_sinodal, contador_extras, lclave_materia_kardex, clavePlanEstudios, claveCarrera)
+        If DT_Inscripciones IsNot Nothing Then
+            For i As Short = 0 To DT_Inscripciones.Rows.Count - 1
+                dt_datagrid = Inserta_Renglones_DataTablexCodigo2(DT_Inscripciones.Rows(i), dt_datagrid, i, DS_Datos, obj_tipo_examen, existen_calificaciones, facultad, cambio_sinodal, contador_extras, lclave_materia_kardex, clavePlanEstudios, claveCarrera)
             Next
         End If
         Return True
@@ -400,38 +400,38 @@ Public Class FormCalif
     ''' ColumnHeader, 2 is DisplayedCells, and any other value is a fixed 100 pixels. Sorting is
     ''' always disabled. The column must already exist in the grid.
     ''' </summary>
-    Private Function Configura_Columna(ByVal dvg_datos As DataGridView, ByVal col_nombre As String, ByVal encabezado As String, ByVal visible As Boolean, _
+    Private Function Configura_Columna(ByVal dgv_datos As DataGridView, ByVal col_nombre As String, ByVal encabezado As String, ByVal visible As Boolean, _
                                        ByVal solo_lectura As Boolean, ByVal agregada As Boolean, ByVal align_header As DataGridViewContentAlignment, _
                                        ByVal align_cell As DataGridViewContentAlignment, ByVal col_col As Color, Optional ByVal ancho As Short = 0) As DataGridView
         If agregada Then
-            dvg_datos.Font = New Font("ARIAL", 9)
-            dvg_datos.Columns.Item(col_nombre).SortMode = DataGridViewColumnSortMode.NotSortable
-            dvg_datos.Columns.Item(col_nombre).Visible = visible
-            dvg_datos.Columns.Item(col_nombre).HeaderText = encabezado
-            dvg_datos.Columns.Item(col_nombre).ReadOnly = solo_lectura
-            dvg_datos.Columns.Item(col_nombre).AutoSizeMode = DataGridViewAutoSizeColumnMode.DisplayedCells
-            dvg_datos.Columns.Item(col_nombre).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
+            dgv_datos.Font = New Font("ARIAL", 9)
+            dgv_datos.Columns.Item(col_nombre).SortMode = DataGridViewColumnSortMode.NotSortable
+            dgv_datos.Columns.Item(col_nombre).Visible = visible
+            dgv_datos.Columns.Item(col_nombre).HeaderText = encabezado
+            dgv_datos.Columns.Item(col_nombre).ReadOnly = solo_lectura
+            dgv_datos.Columns.Item(col_nombre).AutoSizeMode = DataGridViewAutoSizeColumnMode.DisplayedCells
+            dgv_datos.Columns.Item(col_nombre).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
         Else
-            dvg_datos.Font = New Font("ARIAL", 9)
-            dvg_datos.Columns.Item(col_nombre).HeaderCell.Style.Alignment = align_header
-            dvg_datos.Columns.Item(col_nombre).DefaultCellStyle.Alignment = align_cell
-            dvg_datos.Columns.Item(col_nombre).SortMode = DataGridViewColumnSortMode.NotSortable
-            dvg_datos.Columns.Item(col_nombre).Visible = visible
-            dvg_datos.Columns.Item(col_nombre).HeaderText = encabezado
-            dvg_datos.Columns.Item(col_nombre).ReadOnly = solo_lectura
+            dgv_datos.Font = New Font("ARIAL", 9)
+            dgv_datos.Columns.Item(col_nombre).HeaderCell.Style.Alignment = align_header
+            dgv_datos.Columns.Item(col_nombre).DefaultCellStyle.Alignment = align_cell
+            dgv_datos.Columns.Item(col_nombre).SortMode = DataGridViewColumnSortMode.NotSortable
+            dgv_datos.Columns.Item(col_nombre).Visible = visible
+            dgv_datos.Columns.Item(col_nombre).HeaderText = encabezado
+            dgv_datos.Columns.Item(col_nombre).ReadOnly = solo_lectura
             If ancho = 0 Then
-                dvg_datos.Columns.Item(col_nombre).AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
+                dgv_datos.Columns.Item(col_nombre).AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
             ElseIf ancho = 1 Then
-                dvg_datos.Columns.Item(col_nombre).AutoSizeMode = DataGridViewAutoSizeColumnMode.ColumnHeader
+                dgv_datos.Columns.Item(col_nombre).AutoSizeMode = DataGridViewAutoSizeColumnMode.ColumnHeader
             ElseIf ancho = 2 Then
-                dvg_datos.Columns.Item(col_nombre).AutoSizeMode = DataGridViewAutoSizeColumnMode.DisplayedCells
+                dgv_datos.Columns.Item(col_nombre).AutoSizeMode = DataGridViewAutoSizeColumnMode.DisplayedCells
             Else
-                dvg_datos.Columns.Item(col_nombre).Width = 100
+                dgv_datos.Columns.Item(col_nombre).Width = 100
             End If
         End If
 
 
-        Return dvg_datos
+        Return dgv_datos
     End Function
 
     ''' <summary>
@@ -1432,16 +1432,16 @@ Public Class FormCalif
 
     ''' <summary>
     ''' Collects candidates with aplica_pasantia = 1, and also requires clave_tipo = 1 when
-    ''' solo_oblitorias is set. No candidates, or more than three, give Nothing; four candidates,
+    ''' solo_obligatorias is set. No candidates, or more than three, give Nothing; four candidates,
     ''' for example, reject the student.
     ''' </summary>
-    Private Function ValidarNumMateriasPasantia(ByVal dt_materias As DataTable, ByVal solo_oblitorias As Boolean) As ArrayList 'Valida que esten presentes las 3 materias de pasantias
+    Private Function ValidarNumMateriasPasantia(ByVal dt_materias As DataTable, ByVal solo_obligatorias As Boolean) As ArrayList 'Valida que esten presentes las 3 materias de pasantias
         Dim num_materias As Short = 0
         Dim num_optativas As Short = 0
         Dim lmaterias_pasantia As New ArrayList
 
         For i As Short = 0 To dt_materias.Rows.Count - 1
-            If solo_oblitorias Then
+            If solo_obligatorias Then
                 If dt_materias.Rows(i)("clave_tipo") = 1 Then
                     If dt_materias.Rows(i)("aplica_pasantia") = 1 Then
                         num_materias = num_materias + 1
