@@ -1209,23 +1209,22 @@ Public Class FormCalif
     End Function
 
     ''' <summary>
-    ''' In this DataSet the TABLAS values are only positions. INSCRIP is table 0, PARCIAL_PUB table
-    ''' 1, CALIF_NO_PUB table 2 and FALTAS table 7. These are the same positions that PASANTIA calls
-    ''' MATERIAS_P, MATERIAST_NP, MATERIASOB_NP and CREDMAT. Table 7 must have at least one row,
+    ''' The tables are read by their PASANTIA positions. CREDMAT must have at least one row,
     ''' because Rows(0) is read directly.
     ''' </summary>
     Private Function ValidaDatos(ByVal ds_datos As DataSet) As Boolean
-        ' Modality 1 has two paths. While optional credits remain, every subject of table 1 with
-        ' aplica_pasantia = 1 is a candidate. Once they are complete, only the mandatory subjects
-        ' (clave_tipo = 1) of table 2 are candidates. Any other modality always uses table 1.
-        If ds_datos.Tables(TABLAS.FALTAS).Rows(0)("id_modalidad_planestudios") = 1 Then
+        ' Modality 1 has two paths. While optional credits remain, every subject of MATERIAST_NP
+        ' with aplica_pasantia = 1 is a candidate. Once they are complete, only the mandatory
+        ' subjects (clave_tipo = 1) of MATERIASOB_NP are candidates. Any other modality always uses
+        ' MATERIAST_NP.
+        If ds_datos.Tables(PASANTIA.CREDMAT).Rows(0)("id_modalidad_planestudios") = 1 Then
             If ValidarCreditos(ds_datos.Tables(PASANTIA.CREDMAT), ds_datos.Tables(PASANTIA.DATFACULTAD)) Then 'Se verifica si aún tiene cupo para las materias optativas
                 'Línea de plan actual
                 Dim lmaterias_pasantia As ArrayList
-                lmaterias_pasantia = ValidarNumMateriasPasantia(ds_datos.Tables(TABLAS.PARCIAL_PUB), False)
+                lmaterias_pasantia = ValidarNumMateriasPasantia(ds_datos.Tables(PASANTIA.MATERIAST_NP), False)
                 If lmaterias_pasantia IsNot Nothing Then
 
-                    If ValidaPlanEstudiosActual(ds_datos.Tables(PASANTIA.PLANANTERIOR), lmaterias_pasantia, ds_datos.Tables(PASANTIA.REQUISITOS), ds_datos.Tables(PASANTIA.REVALIDACIONES), ds_datos.Tables(TABLAS.INSCRIP)) Then
+                    If ValidaPlanEstudiosActual(ds_datos.Tables(PASANTIA.PLANANTERIOR), lmaterias_pasantia, ds_datos.Tables(PASANTIA.REQUISITOS), ds_datos.Tables(PASANTIA.REVALIDACIONES), ds_datos.Tables(PASANTIA.MATERIAS_P)) Then
                         Dim dt_datagrid As DataTable
                         dt_datagrid = Crea_Columnas_DataTablexCodigo()
                         ' The binding is cleared before the new table is assigned, so the grid
@@ -1236,37 +1235,37 @@ Public Class FormCalif
                         dgv_datos.DataSource = Nothing
                         dgv_datos.DataSource = dt_datagrid
                         dgv_datos = Prepara_Columnas_DataGridView(dgv_datos)
-                        dt_datagrid = InsertaMateriasPasantia(lmaterias_pasantia, ds_datos.Tables(TABLAS.PARCIAL_PUB), dt_datagrid)
+                        dt_datagrid = InsertaMateriasPasantia(lmaterias_pasantia, ds_datos.Tables(PASANTIA.MATERIAST_NP), dt_datagrid)
                         Return True
                     End If
 
                 End If
             Else 'Se termino el plan, se procede a calificar materias obligatorias
                 Dim lmaterias_pasantia As ArrayList
-                lmaterias_pasantia = ValidarNumMateriasPasantia(ds_datos.Tables(TABLAS.CALIF_NO_PUB), True)
+                lmaterias_pasantia = ValidarNumMateriasPasantia(ds_datos.Tables(PASANTIA.MATERIASOB_NP), True)
                 If lmaterias_pasantia IsNot Nothing Then
-                    If ValidaPlanEstudiosActual(ds_datos.Tables(PASANTIA.PLANANTERIOR), lmaterias_pasantia, ds_datos.Tables(PASANTIA.REQUISITOS), ds_datos.Tables(PASANTIA.REVALIDACIONES), ds_datos.Tables(TABLAS.INSCRIP)) Then
+                    If ValidaPlanEstudiosActual(ds_datos.Tables(PASANTIA.PLANANTERIOR), lmaterias_pasantia, ds_datos.Tables(PASANTIA.REQUISITOS), ds_datos.Tables(PASANTIA.REVALIDACIONES), ds_datos.Tables(PASANTIA.MATERIAS_P)) Then
                         Dim dt_datagrid As DataTable
                         dt_datagrid = Crea_Columnas_DataTablexCodigo()
                         dgv_datos.DataSource = Nothing
                         dgv_datos.DataSource = dt_datagrid
                         dgv_datos = Prepara_Columnas_DataGridView(dgv_datos)
-                        dt_datagrid = InsertaMateriasPasantia(lmaterias_pasantia, ds_datos.Tables(TABLAS.PARCIAL_PUB), dt_datagrid)
+                        dt_datagrid = InsertaMateriasPasantia(lmaterias_pasantia, ds_datos.Tables(PASANTIA.MATERIAST_NP), dt_datagrid)
                         Return True
                     End If
                 End If
             End If
         Else 'Para los alumnos de un solo plan de estudios. (AREAS BÁSICAS)
             Dim lmaterias_pasantia As ArrayList
-            lmaterias_pasantia = ValidarNumMateriasPasantia(ds_datos.Tables(TABLAS.PARCIAL_PUB), False)
+            lmaterias_pasantia = ValidarNumMateriasPasantia(ds_datos.Tables(PASANTIA.MATERIAST_NP), False)
             If lmaterias_pasantia IsNot Nothing Then
-                If ValidaPlanEstudiosActual(ds_datos.Tables(PASANTIA.PLANANTERIOR), lmaterias_pasantia, ds_datos.Tables(PASANTIA.REQUISITOS), ds_datos.Tables(PASANTIA.REVALIDACIONES), ds_datos.Tables(TABLAS.INSCRIP)) Then
+                If ValidaPlanEstudiosActual(ds_datos.Tables(PASANTIA.PLANANTERIOR), lmaterias_pasantia, ds_datos.Tables(PASANTIA.REQUISITOS), ds_datos.Tables(PASANTIA.REVALIDACIONES), ds_datos.Tables(PASANTIA.MATERIAS_P)) Then
                     Dim dt_datagrid As DataTable
                     dt_datagrid = Crea_Columnas_DataTablexCodigo()
                     dgv_datos.DataSource = Nothing
                     dgv_datos.DataSource = dt_datagrid
                     dgv_datos = Prepara_Columnas_DataGridView(dgv_datos)
-                    dt_datagrid = InsertaMateriasPasantia(lmaterias_pasantia, ds_datos.Tables(TABLAS.PARCIAL_PUB), dt_datagrid)
+                    dt_datagrid = InsertaMateriasPasantia(lmaterias_pasantia, ds_datos.Tables(PASANTIA.MATERIAST_NP), dt_datagrid)
                     Return True
                 End If
             End If
@@ -1536,7 +1535,7 @@ Public Class FormCalif
 
     ''' <summary>
     ''' Uses the form fields clave_plan, clave_carrera and generacion, which must be set before the
-    ''' call. An empty table 0 turns the result into Nothing and False.
+    ''' call. An empty MATERIAS_P table turns the result into Nothing and False.
     ''' </summary>
     Private Function Cargar_Datos(ByRef DS_Datos As DataSet, ByVal clave_unica As String) As Boolean
 
@@ -1544,7 +1543,7 @@ Public Class FormCalif
         DS_Datos = Consulta_Datos_Pasantia_BD(clave_plan, clave_carrera, clave_unica, generacion)
 
 
-        If DS_Datos Is Nothing OrElse DS_Datos.Tables(TABLAS.INSCRIP).Rows.Count = 0 Then
+        If DS_Datos Is Nothing OrElse DS_Datos.Tables(PASANTIA.MATERIAS_P).Rows.Count = 0 Then
             DS_Datos = Nothing
             Return False
         End If
