@@ -138,7 +138,7 @@ Public Class FormCalif
 
         ' A new connection is created on each load. Consulta_Capturas_BD uses this field, so it
         ' must be set first.
-        sqlconexion = New SqlClient.SqlConnection(My.Settings.conexion.ToString)
+        sqlconexion = New SqlClient.SqlConnection(My.Settings.conexion)
 
         DS_Datos = Consulta_Capturas_BD(clave_ciclo_escolar, periodo, clave_grupo, clave_materia)
         If DS_Datos Is Nothing OrElse DS_Datos.Tables(TABLAS.INSCRIP).Rows.Count = 0 Then
@@ -456,7 +456,7 @@ Public Class FormCalif
         renglon = DT_gridview.NewRow
         ' Column 0 is numero, so Crea_Columnas_DataTablexCodigo2 must keep it first. indice 0
         ' gives number 1.
-        renglon(0) = CStr(indice + 1)
+        renglon(0) = indice + 1
         renglon("clave_unica") = obj_participantes("clave_unica")
         renglon("nombre_alumno") = obj_participantes("alumno")
 
@@ -1283,7 +1283,7 @@ Public Class FormCalif
             Dim o_materia As MATPASANTIA = lmaterias_pasantia(i)
             If o_materia.requisito_pasado = 1 Then
                 For j As Short = 0 To dt_materias.Rows.Count - 1
-                    If CType(lmaterias_pasantia(i), MATPASANTIA).clave_materia = dt_materias.Rows(j)("clave_materia") Then
+                    If o_materia.clave_materia = dt_materias.Rows(j)("clave_materia") Then
                         DT_datagrid = Inserta_Renglones_DataTablexCodigo(dt_materias.Rows(j), DT_datagrid, i)
                     End If
                 Next
@@ -1299,7 +1299,7 @@ Public Class FormCalif
         Dim renglon As DataRow = Nothing
 
         renglon = DT_gridview.NewRow
-        renglon(0) = CStr(indice + 1)
+        renglon(0) = indice + 1
         renglon("clave_materia") = obj_participantes("clave_materia")
         renglon("materia") = obj_participantes("materia")
         DT_gridview.Rows.Add(renglon)
@@ -1415,7 +1415,7 @@ Public Class FormCalif
     Private Function ModificarLista(ByVal lmaterias_pasantia As ArrayList, ByVal clave_materia As String, ByVal valor_nuevo As Short, ByVal revalidacion As Boolean) As ArrayList
         For i As Short = 0 To lmaterias_pasantia.Count - 1
             If CType(lmaterias_pasantia(i), MATPASANTIA).clave_materia = clave_materia Then
-                Dim oMAT As MATPASANTIA = CType(lmaterias_pasantia(i), MATPASANTIA)
+                Dim oMAT As MATPASANTIA = lmaterias_pasantia(i)
                 lmaterias_pasantia.RemoveAt(i)
                 If revalidacion Then
                     oMAT.tiene_revalidacion = valor_nuevo
@@ -1539,7 +1539,7 @@ Public Class FormCalif
     ''' </summary>
     Private Function Cargar_Datos(ByRef DS_Datos As DataSet, ByVal clave_unica As String) As Boolean
 
-        sqlconexion = New SqlClient.SqlConnection(My.Settings.conexion.ToString)
+        sqlconexion = New SqlClient.SqlConnection(My.Settings.conexion)
         DS_Datos = Consulta_Datos_Pasantia_BD(clave_plan, clave_carrera, clave_unica, generacion)
 
 
@@ -1618,9 +1618,6 @@ Public Class FormCalif
     Private Function Busca_Calificaciones_ParcialesOrdinarioxClaveUnica(ByVal DT_ParcialesOrdinarios As DataTable, ByVal clave_unica As String, ByVal renglon As DataRow, ByVal obj_tipo_examen As ComunesCalif.Comunes.TIPOSEXAMEN_MEDICINA, _
                                                ByRef existen_calificaciones As Boolean, ByVal calificaciones As Double, ByVal facultad As String, ByVal num_examenes As Short, ByVal contador_calif As Short, ByVal ordinario As Boolean, _
                                                ByVal obj_participantes As DataRow, ByVal lclave_materia_kardex As ArrayList) As DataRow
-        Dim obj_comunes As New ComunesCalif.Comunes
-        obj_comunes.setCiclo(clave_ciclo_escolar)
-
         If OBJ_COMUNES_CALIF Is Nothing Then
             OBJ_COMUNES_CALIF = New ComunesCalif.Comunes()
             OBJ_COMUNES_CALIF.setCiclo(clave_ciclo_escolar)
@@ -1721,9 +1718,6 @@ Public Class FormCalif
     Private Function Busca_Calificaciones_ParcialExtraOrdinarioxClaveUnica(ByVal DT_ParcialesOrdinarios As DataTable, ByVal clave_unica As String, ByVal renglon As DataRow, ByVal obj_tipo_examen As ComunesCalif.Comunes.TIPOSEXAMEN_MEDICINA, _
                                                ByRef existen_calificaciones As Boolean, ByVal calificaciones As Double, ByVal facultad As String, ByRef mostrar_alumno_por_parcial_ordinario As Boolean, _
                                                ByVal obj_participantes As DataRow) As DataRow
-        Dim OBJ_COMUNES_CALIF As New ComunesCalif.Comunes
-        OBJ_COMUNES_CALIF.setCiclo(clave_ciclo_escolar)
-
         Try
             If DT_ParcialesOrdinarios IsNot Nothing AndAlso DT_ParcialesOrdinarios.Rows.Count > 0 Then
                 For i As Short = 0 To DT_ParcialesOrdinarios.Rows.Count - 1
